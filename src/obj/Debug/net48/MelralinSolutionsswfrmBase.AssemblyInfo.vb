@@ -15,7 +15,7 @@ Imports System.Reflection
 <Assembly: System.Reflection.AssemblyCompanyAttribute("MelralinSolutionsswfrmBase"),  _
  Assembly: System.Reflection.AssemblyConfigurationAttribute("Debug"),  _
  Assembly: System.Reflection.AssemblyFileVersionAttribute("1.0.0.0"),  _
- Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+a44eedcd0c848b8d22ba2fa5d7bf803995949c64"),  _
+ Assembly: System.Reflection.AssemblyInformationalVersionAttribute("1.0.0+42f8bc5dd98b150b1713150a07c26a418cccf52e"),  _
  Assembly: System.Reflection.AssemblyProductAttribute("MelralinSolutionsswfrmBase"),  _
  Assembly: System.Reflection.AssemblyTitleAttribute("MelralinSolutionsswfrmBase"),  _
  Assembly: System.Reflection.AssemblyVersionAttribute("1.0.0.0")> 
