@@ -881,12 +881,11 @@ Public Class swfrmBase
                 'the primary key value part of the where clause in the select statement
 
                 If CType(ctrl, swTextBox).Name = "txtFileNameFromEditComment" Then
-                    ' Text boxes pass type 2 whatever their ZDataType, so a keyed text box is
-                    ' bound as Int. The only exception is txtFileNameFromEditComment, which is
-                    ' bound as VarChar. The nDataType worked out above is not passed on.
+                    ' Text boxes pass the nDataType worked out above. txtFileNameFromEditComment
+                    ' is always bound as VarChar.
                     BuildSQLParts(sSQL, CType(ctrl, swTextBox).ZColumnName, CType(ctrl, swTextBox).Text, 1, CType(ctrl, swTextBox).ZIsKey)
                 Else
-                    BuildSQLParts(sSQL, CType(ctrl, swTextBox).ZColumnName, CType(ctrl, swTextBox).Text, 2, CType(ctrl, swTextBox).ZIsKey)
+                    BuildSQLParts(sSQL, CType(ctrl, swTextBox).ZColumnName, CType(ctrl, swTextBox).Text, nDataType, CType(ctrl, swTextBox).ZIsKey)
                 End If
             End If
 
@@ -919,7 +918,7 @@ Public Class swfrmBase
                 End If
 
                 BuildSQLParts(sSQL, CType(ctrl, swInkEdit).ZColumnName, _
-                CType(ctrl, swInkEdit).Text, 2, CType(ctrl, swInkEdit).ZIsKey)
+                CType(ctrl, swInkEdit).Text, nDataType, CType(ctrl, swInkEdit).ZIsKey)
 
             End If
             If TypeOf ctrl Is swInkEditNumbers Then
@@ -931,7 +930,7 @@ Public Class swfrmBase
 
 
                 BuildSQLParts(sSQL, CType(ctrl, swInkEditNumbers).ZColumnName, _
-                CType(ctrl, swInkEditNumbers).Text, 2, CType(ctrl, swInkEditNumbers).ZIsKey)
+                CType(ctrl, swInkEditNumbers).Text, nDataType, CType(ctrl, swInkEditNumbers).ZIsKey)
 
             End If
 
@@ -1971,6 +1970,7 @@ Public Class swfrmBase
                 "visit_id, screen_id, note) " & _
                 "values (" & gnCurrentVisitId.ToString & "," & ZScreenId.ToString & ",'" & FixQuotesForSql(pbDetails.Notes) & "')"
                 dbHelper.ExecuteNonQuery(gDBConnection1, CommandType.Text, sSQL)
+                bFoundAdditionalNote = True
 
             End If
         End If
@@ -2163,7 +2163,8 @@ Public Class swfrmBase
                         If Not row.Item(o.ColumnName, DataRowVersion.Original) Is System.DBNull.Value Then
                             dtOrig = CType(row.Item(o.ColumnName, DataRowVersion.Original), DateTime)
                             oOrig = dtOrig.ToShortDateString
-
+                        Else
+                            oOrig = ""
                         End If
                     Catch ex As Exception
                         oOrig = ""
