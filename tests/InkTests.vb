@@ -1,0 +1,51 @@
+''' <summary>
+''' Job 8: ink pictures saved into their image column and loaded back, on a Tablet PC and off it.
+''' </summary>
+<TestFixture>
+Public Class InkTests
+
+    <TearDown>
+    Public Sub ResetGlobals()
+        swglobals.gRunningOnTabletPC = False
+    End Sub
+
+    <TestCase(True, 150)>
+    <TestCase(False, 151)>
+    Public Sub StrokesAreSavedAndOpenedAgain(ByVal TabletPC As Boolean, ByVal VisitId As Integer)
+        swglobals.gRunningOnTabletPC = TabletPC
+        Dim screen = Harness.Open(Of InkScreen)(VisitId)
+        screen.DrawStroke()
+        screen.txtPain.Text = "7"
+        Harness.Validate(screen.txtPain)
+        Assert.That(screen.Save(), [Is].True)
+        screen.Close()
+
+        screen = Harness.Open(Of InkScreen)(VisitId)
+
+        Dim ink = If(TabletPC, screen.picDrawing.Ink, screen.picDrawing._inkOverlay.Ink)
+        Assert.That(ink.Strokes.Count, [Is].EqualTo(1))
+        Assert.That(screen.txtPain.Text, [Is].EqualTo("7"))
+        screen.Close()
+    End Sub
+
+    <Test>
+    Public Sub ANewStrokeIsAChangeThatClearBindsAndResetFormUndo()
+        swglobals.gRunningOnTabletPC = True
+        Dim screen = Harness.Open(Of InkScreen)(152)
+        screen.DrawStroke()
+        Assert.That(screen.Save(), [Is].True)
+        screen.Close()
+        screen = Harness.Open(Of InkScreen)(152)
+        Assert.That(screen.ScreenHasChanges(), [Is].False)
+
+        screen.DrawStroke()
+        Assert.That(screen.ScreenHasChanges(), [Is].True)
+        screen.ClearBinds(screen)
+        Assert.That(screen.picDrawing.Ink.Strokes.Count, [Is].EqualTo(0))
+        screen.ResetForm()
+
+        Assert.That(screen.picDrawing.Ink.Strokes.Count, [Is].EqualTo(1))
+        screen.Close()
+    End Sub
+
+End Class
