@@ -1,0 +1,74 @@
+''' <summary>
+''' The host program's part, and no more: sets the globals, owns the status bar, opens the visit
+''' screen as an MDI child, and its menu saves, resets and erases the active screen.
+''' </summary>
+Public Class MainWindow
+    Inherits Form
+
+    Private ReadOnly statusBar As New StatusBar
+
+    Public Shared Sub Main()
+        Application.Run(New MainWindow)
+    End Sub
+
+    Public Sub New()
+        Dim connectionString As String = Configuration.ConfigurationManager.ConnectionStrings("clinic").ConnectionString
+        swglobals.gDBConnection1 = New SqlConnection(connectionString)
+        swglobals.gDBConnection2 = New SqlConnection(connectionString)
+        swglobals.gDBConnection1.Open()
+        swglobals.gDBConnection2.Open()
+        swglobals.gMdiStatusBar = statusBar
+        swglobals.gnEmployeeId = 1
+        swglobals.gnCurrentVisitId = 1001
+        swglobals.gHelpFile = "clinic.chm"
+        swglobals.gEnableAuditing = True
+
+        Text = "Clinic"
+        IsMdiContainer = True
+        ClientSize = New Size(640, 480)
+        Dim menu As New MenuStrip
+        Dim screenMenu As New ToolStripMenuItem("&Screen")
+        screenMenu.DropDownItems.Add("&Open visit", Nothing, AddressOf OpenVisit)
+        screenMenu.DropDownItems.Add("&Save", Nothing, Sub() ActiveScreen(Sub(s) s.Save()))
+        screenMenu.DropDownItems.Add("&Reset", Nothing, Sub() ActiveScreen(Sub(s) s.ResetForm()))
+        screenMenu.DropDownItems.Add("&Erase", Nothing, Sub() ActiveScreen(Sub(s) s.FormDataErase()))
+        screenMenu.DropDownItems.Add("&Close", Nothing, Sub() ActiveScreen(Sub(s) s.Close()))
+        menu.Items.Add(screenMenu)
+        MainMenuStrip = menu
+        Controls.Add(statusBar)
+        Controls.Add(menu)
+    End Sub
+
+    Private Sub OpenVisit(ByVal sender As Object, ByVal e As EventArgs)
+        Dim screen As New VisitScreen
+        screen.txtVisitId.Text = swglobals.gnCurrentVisitId.ToString
+        screen.MdiParent = Me
+        AddHandler screen.FormClosing, AddressOf ScreenClosing
+        screen.Show()
+    End Sub
+
+    ''' <summary>
+    ''' Validating the screen's controls first brings what was typed into its row.
+    ''' </summary>
+    Private Sub ActiveScreen(ByVal Action As Action(Of swfrmBase))
+        Dim screen As swfrmBase = TryCast(ActiveMdiChild, swfrmBase)
+        If Not screen Is Nothing Then
+            screen.ValidateChildren()
+            Action(screen)
+        End If
+    End Sub
+
+    Private Sub ScreenClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
+        Dim screen As swfrmBase = CType(sender, swfrmBase)
+        screen.ValidateChildren()
+        If screen.ScreenHasChanges() Then
+            Select Case MessageBox.Show("Save the changes?", screen.Text, MessageBoxButtons.YesNoCancel)
+                Case DialogResult.Yes
+                    e.Cancel = Not screen.Save()
+                Case DialogResult.Cancel
+                    e.Cancel = True
+            End Select
+        End If
+    End Sub
+
+End Class
