@@ -22,10 +22,11 @@ Public Class MainWindow
         swglobals.gnCurrentVisitId = 1001
         swglobals.gHelpFile = "clinic.chm"
         swglobals.gEnableAuditing = True
+        swglobals.gCheckedColor2 = Color.PaleGreen
 
         Text = "Clinic"
         IsMdiContainer = True
-        ClientSize = New Size(640, 480)
+        ClientSize = New Size(760, 560)
         Dim menu As New MenuStrip
         Dim screenMenu As New ToolStripMenuItem("&Screen")
         screenMenu.DropDownItems.Add("&Open visit", Nothing, AddressOf OpenVisit)
@@ -37,6 +38,7 @@ Public Class MainWindow
         MainMenuStrip = menu
         Controls.Add(statusBar)
         Controls.Add(menu)
+        AddHandler Shown, AddressOf OpenVisit
     End Sub
 
     Private Sub OpenVisit(ByVal sender As Object, ByVal e As EventArgs)
@@ -48,19 +50,20 @@ Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Validating the screen's controls first brings what was typed into its row.
+    ''' Validating the screen's active control first brings what was typed there into its row, as
+    ''' focus leaving it would.
     ''' </summary>
     Private Sub ActiveScreen(ByVal Action As Action(Of swfrmBase))
         Dim screen As swfrmBase = TryCast(ActiveMdiChild, swfrmBase)
         If Not screen Is Nothing Then
-            screen.ValidateChildren()
+            screen.Validate()
             Action(screen)
         End If
     End Sub
 
     Private Sub ScreenClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
         Dim screen As swfrmBase = CType(sender, swfrmBase)
-        screen.ValidateChildren()
+        screen.Validate()
         If screen.ScreenHasChanges() Then
             Select Case MessageBox.Show("Save the changes?", screen.Text, MessageBoxButtons.YesNoCancel)
                 Case DialogResult.Yes
