@@ -142,4 +142,23 @@ Public Class ControlTests
         Assert.That(screen.txtName.DataBindings.Count, [Is].EqualTo(0))
     End Sub
 
+    <Test>
+    Public Sub HelpOpensTheHelpFileAtTheScreensTopic()
+        Dim shown As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(shown & ".sh", "#!/bin/sh" & vbLf & "echo ""$@"" > " & shown & vbLf)
+        Process.Start("chmod", "+x " & shown & ".sh").WaitForExit()
+        Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", shown & ".sh")
+        swglobals.gHelpFile = "clinic.chm"
+        Dim screen = Harness.Open(Of DemoScreen)(138, Sub(s) s.ZHelpTopic = "visits.htm")
+
+        GetType(Control).GetMethod("OnHelpRequested", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(screen, {New HelpEventArgs(Point.Empty)})
+
+        Dim waited = Stopwatch.StartNew()
+        While New IO.FileInfo(shown).Length = 0 And waited.ElapsedMilliseconds < 5000
+            Threading.Thread.Sleep(50)
+        End While
+        Assert.That(IO.File.ReadAllText(shown).Trim(), [Is].EqualTo("clinic.chm::/visits.htm"))
+        screen.Close()
+    End Sub
+
 End Class
