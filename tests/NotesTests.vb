@@ -65,4 +65,23 @@ Public Class NotesTests
         screen.Close()
     End Sub
 
+    <Test>
+    Public Sub NotesAndRowAreSavedWhenEveryCommandReconnects()
+        Harness.Exec("insert into demo_screen (visit_id, patient_id, name, row_version) values (123, 9, 'Joe', 1)")
+        Melralin.Solutions.swdbhelper.dbHelper.bAlwaysReconnect = True
+        Try
+            Dim screen = Harness.Open(Of DemoScreen)(123, Sub(s) s.ShowDetails = swglobals.AdditionalDetailsType.Notes)
+            Details(screen).Notes = "Reconnected"
+            screen.txtName.Text = "Jon"
+            Harness.Validate(screen.txtName)
+
+            Assert.That(screen.Save(), [Is].True)
+            screen.Close()
+        Finally
+            Melralin.Solutions.swdbhelper.dbHelper.bAlwaysReconnect = False
+        End Try
+
+        Assert.That(Harness.Scalar("select name || '/' || note from demo_screen join phys_exam_additional_notes using (visit_id) where visit_id = 123"), [Is].EqualTo("Jon/Reconnected"))
+    End Sub
+
 End Class

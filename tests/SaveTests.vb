@@ -116,4 +116,19 @@ Public Class SaveTests
         screen.Close()
     End Sub
 
+    <Test>
+    Public Sub UntouchedMasksEmptyCombosAndDisabledRadiosAreSavedAsNull()
+        Harness.Exec("insert into demo_screen (visit_id, patient_id, answer, flag, phone, row_version) values (109, 9, 'Yes', 'A', '555-0100', 1)")
+        Dim screen = Harness.Open(Of DemoScreen)(109)
+        screen.txtPhone.Text = "___-____"
+        screen.cboFlag.SelectedIndex = -1
+        screen.rbYes.Enabled = False
+        Harness.Validate(screen.txtPhone, screen.cboFlag)
+
+        Assert.That(screen.Save(), [Is].True)
+
+        Assert.That(Harness.Scalar("select count(*) from demo_screen where visit_id = 109 and answer is null and flag is null and phone is null"), [Is].EqualTo(1))
+        screen.Close()
+    End Sub
+
 End Class

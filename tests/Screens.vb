@@ -8,7 +8,7 @@ Public Class DemoScreen
 
     Public Const TableDdl As String = "create table demo_screen (visit_id int not null primary key, patient_id int, name varchar(50) check (name <> 'refused'), " & _
         "amount decimal(10,2), visit_dt datetime, flag varchar(10), smoker varchar(20), answer varchar(10), seen_dt datetime, " & _
-        "grade varchar(10), row_version smallint, create_dt datetime, update_dt datetime, create_employee_id int, update_employee_id int)"
+        "grade varchar(10), phone varchar(20), row_version smallint, create_dt datetime, update_dt datetime, create_employee_id int, update_employee_id int)"
 
     Public Calls As New List(Of String)
     Public Errors As New List(Of String)
@@ -21,6 +21,7 @@ Public Class DemoScreen
     Public txtName As New swTextBox With {.ZColumnName = "name"}
     Public txtAmount As New swTextBox With {.ZColumnName = "amount", .ZDataType = "Decimal"}
     Public txtVisitDt As New swTextBox With {.ZColumnName = "visit_dt", .ZDataType = "Date"}
+    Public txtPhone As New swTextBox With {.ZColumnName = "phone", .Z_Val_MaskEdit = "___-____"}
     Public cboFlag As New swComboBox With {.ZColumnName = "flag", .DropDownStyle = ComboBoxStyle.DropDownList}
     Public chkSmoker As New swCheckBox With {.ZColumnName = "smoker", .Text = "Smoker"}
     Public rbYes As New swRadioButton With {.Name = "rbYes", .ZColumnName = "answer", .ZFamily = 1, .Text = "Yes"}
@@ -49,7 +50,7 @@ Public Class DemoScreen
         cboFlag.DisplayMember = "description"
         cboFlag.ValueMember = "code"
         Dim top As Integer = 4
-        For Each c As Control In New Control() {txtVisitId, txtPatientId, lblName, txtName, txtVisitDt, btnGrade, cboLearn}
+        For Each c As Control In New Control() {txtVisitId, txtPatientId, lblName, txtName, txtVisitDt, txtPhone, btnGrade, cboLearn}
             c.SetBounds(4, top, 200, 24)
             top += 28
         Next
@@ -60,7 +61,7 @@ Public Class DemoScreen
         grpSmoker.SetBounds(210, 30, 180, 48)
         cboFlag.SetBounds(2, 2, 200, 24)
         pnlFlag.Controls.Add(cboFlag)
-        pnlFlag.SetBounds(4, 200, 206, 30)
+        pnlFlag.SetBounds(4, 228, 206, 30)
         txtAmount.SetBounds(4, 4, 100, 24)
         dtpSeen.SetBounds(4, 32, 160, 24)
         lblAmount.SetBounds(110, 4, 60, 24)
@@ -68,7 +69,7 @@ Public Class DemoScreen
         tpSkip.Controls.Add(txtSkipped)
         tabs.TabPages.AddRange(New TabPage() {tpMain, tpSkip})
         tabs.SetBounds(210, 92, 200, 110)
-        Controls.AddRange(New Control() {txtVisitId, txtPatientId, lblName, txtName, txtVisitDt, btnGrade, cboLearn, rbYes, rbNo, grpSmoker, pnlFlag, tabs})
+        Controls.AddRange(New Control() {txtVisitId, txtPatientId, lblName, txtName, txtVisitDt, txtPhone, btnGrade, cboLearn, rbYes, rbNo, grpSmoker, pnlFlag, tabs})
     End Sub
 
     Public Overrides Function LoadStart(ByVal NewForm As Boolean) As Boolean
