@@ -44,6 +44,7 @@ Public Class MainWindow
     Private Sub OpenVisit(ByVal sender As Object, ByVal e As EventArgs)
         Dim screen As New VisitScreen
         screen.txtVisitId.Text = swglobals.gnCurrentVisitId.ToString
+        screen.Text &= " " & screen.txtVisitId.Text
         screen.MdiParent = Me
         AddHandler screen.FormClosing, AddressOf ScreenClosing
         screen.Show()

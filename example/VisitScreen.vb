@@ -4,7 +4,7 @@
 Public Class VisitScreen
     Inherits swfrmBase
 
-    Public txtVisitId As New swTextBox With {.ZColumnName = "visit_id", .ZIsKey = True, .ZDataType = "Number", .ReadOnly = True}
+    Public txtVisitId As New swTextBox With {.ZColumnName = "visit_id", .ZIsKey = True, .ZDataType = "Number", .Visible = False}
     Private ReadOnly txtComplaint As New swTextBox With {.ZColumnName = "complaint"}
     Private ReadOnly txtVisitDt As New swTextBox With {.ZColumnName = "visit_dt", .ZDataType = "Date"}
     Private ReadOnly cboStatus As New swComboBox With {.ZColumnName = "status", .DropDownStyle = ComboBoxStyle.DropDownList}
@@ -26,9 +26,9 @@ Public Class VisitScreen
         cboStatus.DisplayMember = "description"
         cboStatus.ValueMember = "code"
         Dim top As Integer = 12
-        Dim captions As String() = {"Visit", "Complaint", "Date", "Status"}
-        Dim fields As Control() = {txtVisitId, txtComplaint, txtVisitDt, cboStatus}
-        For i As Integer = 0 To 3
+        Dim captions As String() = {"Complaint", "Date", "Status"}
+        Dim fields As Control() = {txtComplaint, txtVisitDt, cboStatus}
+        For i As Integer = 0 To 2
             Controls.Add(New Label With {.Text = captions(i), .Bounds = New Rectangle(12, top + 3, 90, 24)})
             fields(i).SetBounds(110, top, 220, 24)
             Controls.Add(fields(i))
@@ -37,7 +37,7 @@ Public Class VisitScreen
         chkFollowUp.SetBounds(110, top, 120, 24)
         rbNew.SetBounds(110, top + 34, 80, 24)
         rbReturning.SetBounds(200, top + 34, 110, 24)
-        Controls.AddRange(New Control() {chkFollowUp, rbNew, rbReturning})
+        Controls.AddRange(New Control() {txtVisitId, chkFollowUp, rbNew, rbReturning})
     End Sub
 
 End Class

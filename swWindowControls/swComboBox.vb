@@ -9,6 +9,22 @@ Public Class swComboBox
     Public Property ZDataType As String = ""
     Public Property OriginalValue As String = ""
 
+    ''' <summary>
+    ''' Under Mono, -1 on a combo with a DataSource whose selected item is not the first moves it to
+    ''' the first item; a second -1 leaves it empty.
+    ''' </summary>
+    Public Overrides Property SelectedIndex As Integer
+        Get
+            Return MyBase.SelectedIndex
+        End Get
+        Set(ByVal value As Integer)
+            MyBase.SelectedIndex = value
+            If value = -1 Then
+                MyBase.SelectedIndex = -1
+            End If
+        End Set
+    End Property
+
 End Class
 
 ''' <summary>

@@ -81,7 +81,7 @@ Public Class ControlTests
 
     <Test>
     Public Sub FormDataEraseClearsTheVisibleFieldsAndNotes()
-        Harness.Exec("insert into demo_screen (visit_id, patient_id, name, amount, smoker, answer, flag, grade, row_version) values (134, 9, 'Hal', 2, 'Smoker', 'No', 'A', 'Mild', 1)")
+        Harness.Exec("insert into demo_screen (visit_id, patient_id, name, amount, smoker, answer, flag, grade, row_version) values (134, 9, 'Hal', 2, 'Smoker', 'No', 'I', 'Mild', 1)")
         Harness.Exec("insert into phys_exam_additional_notes (visit_id, screen_id, note) values (134, 12, 'A note')")
         Dim screen = Harness.Open(Of DemoScreen)(134, Sub(s) s.ShowDetails = swglobals.AdditionalDetailsType.Notes)
 
