@@ -51,20 +51,33 @@ Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Validating the screen's active control first brings what was typed there into its row, as
-    ''' focus leaving it would.
+    ''' Validates the screen's active control (ValidateActiveControl), which brings what was typed
+    ''' there into its row as focus leaving it would, then runs the action on the screen.
     ''' </summary>
     Private Sub ActiveScreen(ByVal Action As Action(Of swfrmBase))
         Dim screen As swfrmBase = TryCast(ActiveMdiChild, swfrmBase)
         If Not screen Is Nothing Then
-            screen.Validate()
+            ValidateActiveControl(screen)
             Action(screen)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' What Validate does, which Mono does not carry out: the active control's bindings write its
+    ''' value into the row. ValidateChildren would write every control's, and so turn the nulls of
+    ''' untouched radio buttons and text boxes into empty strings.
+    ''' </summary>
+    Private Shared Sub ValidateActiveControl(ByVal Screen As swfrmBase)
+        If Not Screen.ActiveControl Is Nothing Then
+            For Each bind As Binding In Screen.ActiveControl.DataBindings
+                bind.WriteValue()
+            Next
         End If
     End Sub
 
     Private Sub ScreenClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
         Dim screen As swfrmBase = CType(sender, swfrmBase)
-        screen.Validate()
+        ValidateActiveControl(screen)
         If screen.ScreenHasChanges() Then
             Select Case MessageBox.Show("Save the changes?", screen.Text, MessageBoxButtons.YesNoCancel)
                 Case DialogResult.Yes
