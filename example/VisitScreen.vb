@@ -40,4 +40,14 @@ Public Class VisitScreen
         Controls.AddRange(New Control() {txtVisitId, chkFollowUp, rbNew, rbReturning})
     End Sub
 
+    ''' <summary>
+    ''' Mono's Form calls this before it closes, where .NET validates only the active control, as
+    ''' the main window does (ScreenClosing). Validating every control would write the nulls of
+    ''' untouched radio buttons and text boxes back as empty strings, so that closing an untouched
+    ''' visit would ask to save changes nobody made.
+    ''' </summary>
+    Public Overrides Function ValidateChildren() As Boolean
+        Return True
+    End Function
+
 End Class
