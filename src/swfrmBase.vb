@@ -434,6 +434,14 @@ Public Class swfrmBase
                                     End If
                                 End If
                             End If
+                        ElseIf bInkPicturePresent And Not bAlreadySetPictureBind Then
+                            ' While the treatment image is hidden, the ink columns keep the row's
+                            ' stored value.
+                            LoadAdapterBinds(myDataAdapter, sInkColumn, SqlDbType.Image)
+                            If Not sInkColumn2 = "" Then
+                                LoadAdapterBinds(myDataAdapter, sInkColumn2, SqlDbType.Image)
+                            End If
+                            bAlreadySetPictureBind = True
                         End If 'gontreatmentscreen
 
 
@@ -1024,6 +1032,7 @@ Public Class swfrmBase
             End If
 
             sValueColumn = ""
+            nValueColumn = 0
             If TypeOf ctrl Is swRadioButton Then
 
                 If ColorCheckedControls Then
@@ -1393,7 +1402,7 @@ Public Class swfrmBase
                         Else
                             ' While a treatment-screen image is hidden, the overlay keeps its own
                             ' Ink and is not tied to inkForm. Save checks the same flags and then
-                            ' writes no ink parameters.
+                            ' keeps the stored ink.
                             If Not (gOnTreatmentScreen And (gHideTreatmentImageAP Or gHideTreatmentImageLat)) Then
                                 CType(ctrl, swInkPicture)._inkOverlay.Enabled = False
 
@@ -1983,6 +1992,7 @@ Public Class swfrmBase
         For Each ctrl In Me.Controls
             If TypeOf ctrl Is TabControl Then
                 With CType(ctrl, TabControl)
+                    TabIndex = 0
 
 
                     .SuspendLayout()

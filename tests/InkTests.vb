@@ -7,6 +7,8 @@ Public Class InkTests
     <TearDown>
     Public Sub ResetGlobals()
         swglobals.gRunningOnTabletPC = False
+        swglobals.gOnTreatmentScreen = False
+        swglobals.gHideTreatmentImageAP = False
     End Sub
 
     <TestCase(True, 150)>
@@ -25,6 +27,30 @@ Public Class InkTests
         Dim ink = If(TabletPC, screen.picDrawing.Ink, screen.picDrawing._inkOverlay.Ink)
         Assert.That(ink.Strokes.Count, [Is].EqualTo(1))
         Assert.That(screen.txtPain.Text, [Is].EqualTo("7"))
+        screen.Close()
+    End Sub
+
+    <Test>
+    Public Sub AScreenWithItsTreatmentImageHiddenSavesAndKeepsTheStoredStrokes()
+        Dim screen = Harness.Open(Of InkScreen)(153)
+        screen.DrawStroke()
+        Assert.That(screen.Save(), [Is].True)
+        screen.Close()
+        swglobals.gOnTreatmentScreen = True
+        swglobals.gHideTreatmentImageAP = True
+        screen = Harness.Open(Of InkScreen)(153)
+        screen.txtPain.Text = "4"
+        Harness.Validate(screen.txtPain)
+
+        Dim saved As Boolean = False
+        Assert.That(Harness.Answering(Sub() saved = screen.Save()), [Is].Empty)
+        Assert.That(saved, [Is].True)
+        screen.Close()
+
+        swglobals.gHideTreatmentImageAP = False
+        screen = Harness.Open(Of InkScreen)(153)
+        Assert.That(screen.picDrawing._inkOverlay.Ink.Strokes.Count, [Is].EqualTo(1))
+        Assert.That(screen.txtPain.Text, [Is].EqualTo("4"))
         screen.Close()
     End Sub
 
