@@ -1072,7 +1072,7 @@ Public Class swfrmBase
                     End If
 
                     If CType(ctrl, swRadioButton).ZFamily = 1 Then
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swRadioButton).ZColumnName, 22)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swRadioButton).ZColumnName, SqlDbType.VarChar)
                     End If
 
                 End If
@@ -1100,7 +1100,7 @@ Public Class swfrmBase
                     ctrl.DataBindings.Add("ZDatabaseValue", myDataset, sTableName + "." & _
                     CType(ctrl, swCheckBox).ZColumnName)
 
-                    LoadAdapterBinds(myDataAdapter, CType(ctrl, swCheckBox).ZColumnName, 3)
+                    LoadAdapterBinds(myDataAdapter, CType(ctrl, swCheckBox).ZColumnName, SqlDbType.Char)
                     ' A null column leaves the box unchecked and any non-empty value checks it. An
                     ' empty string compares equal to Nothing, so "" also unchecks it.
                     If CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(CType(ctrl, swCheckBox).ZColumnName) Is Convert.DBNull Then
@@ -1132,7 +1132,7 @@ Public Class swfrmBase
                             nValueColumn = Convert.ToInt32(CType(ctrl, swTextBox).Text)
                         End If
 
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, 8)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, SqlDbType.Int)
                         AddHandler bind.Format, AddressOf CType(ctrl, swTextBox).IntToString
                         AddHandler bind.Parse, AddressOf CType(ctrl, swTextBox).StringToInt
 
@@ -1141,7 +1141,7 @@ Public Class swfrmBase
                             n_valueColumn = Convert.ToInt64(CType(ctrl, swTextBox).Text)
                         End If
 
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, 8)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, SqlDbType.Int)
 
                         AddHandler bind.Format, AddressOf CType(ctrl, swTextBox).BigIntToString
                         AddHandler bind.Parse, AddressOf CType(ctrl, swTextBox).StringToBigInt
@@ -1152,27 +1152,27 @@ Public Class swfrmBase
                             nValueColumn = Convert.ToInt32(CType(ctrl, swTextBox).Text)
                         End If
 
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, 16)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, SqlDbType.SmallInt)
                     ElseIf CType(ctrl, swTextBox).ZDataType = "Date" Then
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, 15)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, SqlDbType.SmallDateTime)
                         AddHandler bind.Format, AddressOf CType(ctrl, swTextBox).DateToString
                         AddHandler bind.Parse, AddressOf CType(ctrl, swTextBox).StringToDate
 
                     ElseIf CType(ctrl, swTextBox).ZDataType = "Decimal" Then
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, 22)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, SqlDbType.VarChar)
 
                         AddHandler bind.Format, AddressOf CType(ctrl, swTextBox).DecimalToString
                         AddHandler bind.Parse, AddressOf CType(ctrl, swTextBox).StringToDecimal
 
 
                     ElseIf CType(ctrl, swTextBox).ZDataType = "Text" Then
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, 18)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, SqlDbType.Text)
 
                     Else
                         If Not CType(ctrl, swTextBox).Text = "" Then
                             sValueColumn = CType(ctrl, swTextBox).Text
                         End If
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, 22)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, SqlDbType.VarChar)
 
                     End If
 
@@ -1228,7 +1228,7 @@ Public Class swfrmBase
 
                         MessageBox.Show(ei.Message)
                     End Try
-                    LoadAdapterBinds(myDataAdapter, CType(ctrl, swDateTimePicker).ZColumnName, 4)
+                    LoadAdapterBinds(myDataAdapter, CType(ctrl, swDateTimePicker).ZColumnName, SqlDbType.DateTime)
                 End If
 
             End If
@@ -1243,9 +1243,9 @@ Public Class swfrmBase
                     End If
 
                     If CType(ctrl, swComboBox).ZDataType = "Number" Then
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swComboBox).ZColumnName, 8)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swComboBox).ZColumnName, SqlDbType.Int)
                     Else
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swComboBox).ZColumnName, 22)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swComboBox).ZColumnName, SqlDbType.VarChar)
                     End If
 
                     ' Columns and controls are added at the same index in two lists, which
@@ -1261,7 +1261,7 @@ Public Class swfrmBase
                 If Not CType(ctrl, swRichTextBox).ZColumnName = "" Then
                     ctrl.DataBindings.Add("Text", myDataset, sTableName + "." & _
                         CType(ctrl, swRichTextBox).ZColumnName)
-                    LoadAdapterBinds(myDataAdapter, CType(ctrl, swRichTextBox).ZColumnName, 22)
+                    LoadAdapterBinds(myDataAdapter, CType(ctrl, swRichTextBox).ZColumnName, SqlDbType.VarChar)
 
 
                 End If
@@ -1274,18 +1274,18 @@ Public Class swfrmBase
                         If CType(ctrl, swInkEdit).Text <> "" Then
                             nValueColumn = Convert.ToInt32(CType(ctrl, swInkEdit).Text)
                         End If
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEdit).ZColumnName, 8)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEdit).ZColumnName, SqlDbType.Int)
                     ElseIf CType(ctrl, swInkEdit).ZDataType = "Smallint" Then
                         If Not CType(ctrl, swInkEdit).Text = "" Then
                             nValueColumn = Convert.ToInt32(CType(ctrl, swInkEdit).Text)
                         End If
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEdit).ZColumnName, 16)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEdit).ZColumnName, SqlDbType.SmallInt)
 
                     Else
                         If CType(ctrl, swInkEdit).Text <> "" Then
                             sValueColumn = CType(ctrl, swInkEdit).Text
                         End If
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEdit).ZColumnName, 22)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEdit).ZColumnName, SqlDbType.VarChar)
                     End If
 
 
@@ -1326,18 +1326,18 @@ Public Class swfrmBase
                         If CType(ctrl, swInkEditNumbers).Text <> "" Then
                             nValueColumn = Convert.ToInt32(CType(ctrl, swInkEditNumbers).Text)
                         End If
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEditNumbers).ZColumnName, 8)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEditNumbers).ZColumnName, SqlDbType.Int)
                     ElseIf CType(ctrl, swInkEditNumbers).ZDataType = "Smallint" Then
                         If CType(ctrl, swInkEditNumbers).Text <> "" Then
                             nValueColumn = Convert.ToInt32(CType(ctrl, swInkEditNumbers).Text)
                         End If
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEditNumbers).ZColumnName, 16)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEditNumbers).ZColumnName, SqlDbType.SmallInt)
 
                     Else
                         If CType(ctrl, swInkEditNumbers).Text <> "" Then
                             sValueColumn = CType(ctrl, swInkEditNumbers).Text
                         End If
-                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEditNumbers).ZColumnName, 22)
+                        LoadAdapterBinds(myDataAdapter, CType(ctrl, swInkEditNumbers).ZColumnName, SqlDbType.VarChar)
                     End If
 
 
@@ -1469,7 +1469,7 @@ Public Class swfrmBase
                     ctrl.DataBindings.Add("ZDatabaseValue", myDataset, sTableName + "." & _
                     CType(ctrl, swCycleButton).ZColumnName)
 
-                    LoadAdapterBinds(myDataAdapter, CType(ctrl, swCycleButton).ZColumnName, 3)
+                    LoadAdapterBinds(myDataAdapter, CType(ctrl, swCycleButton).ZColumnName, SqlDbType.Char)
                     ' A non-empty stored value shows the cycle button in yellow.
                     If Not CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(CType(ctrl, swCycleButton).ZColumnName) Is Convert.DBNull Then
                         If CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(CType(ctrl, swCycleButton).ZColumnName) <> "" Then
