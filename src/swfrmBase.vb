@@ -1618,10 +1618,10 @@ Public Class swfrmBase
                 If Not swRadioButton.ZColumnName = "" Then
                     ' A disabled radio button forces its column to null whatever was loaded.
                     If swRadioButton.Enabled = False Then
-                        CType(swRadioButton, RadioButton).Checked = False
+                        swRadioButton.Checked = False
                         swRadioButton.ZDatabaseValue = Nothing
                         CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(swRadioButton.ZColumnName) = Convert.DBNull
-                    ElseIf CType(swRadioButton, RadioButton).Checked = False Then
+                    ElseIf swRadioButton.Checked = False Then
 
                         ' On a new record an unchecked radio button is unbound, so it cannot write
                         ' its value into the row.
@@ -1637,7 +1637,7 @@ Public Class swfrmBase
 
                 If Not swComboBox.ZColumnName = "" Then
                     ' An empty selection or "-1" is stored as null.
-                    If CType(CType(swComboBox, ComboBox).SelectedValue, String) = "" Or CType(CType(swComboBox, ComboBox).SelectedValue, String) = "-1" Then
+                    If CType(swComboBox.SelectedValue, String) = "" Or CType(swComboBox.SelectedValue, String) = "-1" Then
                         CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(swComboBox.ZColumnName) = Convert.DBNull
 
                     End If
@@ -1814,14 +1814,14 @@ Public Class swfrmBase
     Private Sub swfrmBase_HelpRequested(ByVal sender As Object, ByVal hlpevent As System.Windows.Forms.HelpEventArgs) Handles MyBase.HelpRequested
         ' A missing or empty topic opens the table of contents of gHelpFile.
         If ZHelpTopic Is Nothing Then
-            Help.ShowHelp(CType(Me, Control), gHelpFile, HelpNavigator.TableOfContents)
+            Help.ShowHelp(Me, gHelpFile, HelpNavigator.TableOfContents)
             Exit Sub
         End If
 
         If ZHelpTopic = "" Then
-            Help.ShowHelp(CType(Me, Control), gHelpFile, HelpNavigator.TableOfContents)
+            Help.ShowHelp(Me, gHelpFile, HelpNavigator.TableOfContents)
         Else
-            Help.ShowHelp(CType(Me, Control), gHelpFile, ZHelpTopic)
+            Help.ShowHelp(Me, gHelpFile, ZHelpTopic)
         End If
 
     End Sub
@@ -2045,51 +2045,51 @@ Public Class swfrmBase
             If TypeOf ctrl Is swRadioButton Then
 
                 If Not CType(ctrl, swRadioButton).ZColumnName = "" Then
-                    CType(ctrl, Control).DataBindings.Clear()
+                    ctrl.DataBindings.Clear()
                 End If
             End If
 
             If TypeOf ctrl Is swCheckBox Then
 
                 If Not CType(ctrl, swCheckBox).ZColumnName = "" Then
-                    CType(ctrl, Control).DataBindings.Clear()
+                    ctrl.DataBindings.Clear()
                 End If
             End If
 
             If TypeOf ctrl Is swTextBox Then
                 If Not CType(ctrl, swTextBox).ZColumnName = "" Then
-                    CType(ctrl, Control).DataBindings.Clear()
+                    ctrl.DataBindings.Clear()
                 End If
             End If
             If TypeOf ctrl Is swDateTimePicker Then
 
                 If Not CType(ctrl, swDateTimePicker).ZColumnName = "" Then
-                    CType(ctrl, Control).DataBindings.Clear()
+                    ctrl.DataBindings.Clear()
                 End If
             End If
             If TypeOf ctrl Is swComboBox Then
 
                 If Not CType(ctrl, swComboBox).ZColumnName = "" Then
-                    CType(ctrl, Control).DataBindings.Clear()
+                    ctrl.DataBindings.Clear()
                 End If
             End If
             If TypeOf ctrl Is swRichTextBox Then
                 If Not CType(ctrl, swRichTextBox).ZColumnName = "" Then
-                    CType(ctrl, Control).DataBindings.Clear()
+                    ctrl.DataBindings.Clear()
                 End If
             End If
             If TypeOf ctrl Is swInkEdit Then
 
                 If Not CType(ctrl, swInkEdit).ZColumnName = "" Then
 
-                    CType(ctrl, Control).DataBindings.Clear()
+                    ctrl.DataBindings.Clear()
                 End If
             End If
             If TypeOf ctrl Is swInkEditNumbers Then
 
                 If Not CType(ctrl, swInkEditNumbers).ZColumnName = "" Then
 
-                    CType(ctrl, Control).DataBindings.Clear()
+                    ctrl.DataBindings.Clear()
                 End If
             End If
 
@@ -2138,7 +2138,7 @@ Public Class swfrmBase
         End If
 
         If myDataset.Tables(ZTableName).Columns.Contains("case_id") Then
-            If Not CType(Me.BindingContext(myDataset, ZTableName).Current("case_id"), Object) Is DBNull.Value Then
+            If Not Me.BindingContext(myDataset, ZTableName).Current("case_id") Is DBNull.Value Then
                 nCaseId = CType(Me.BindingContext(myDataset, ZTableName).Current("case_id"), Integer)
             End If
         Else
@@ -2470,7 +2470,7 @@ Public Class swfrmBase
         End If
 
         If myDataset.Tables(ZTableName).Columns.Contains("case_id") Then
-            If Not CType(Me.BindingContext(myDataset, ZTableName).Current("case_id"), Object) Is DBNull.Value Then
+            If Not Me.BindingContext(myDataset, ZTableName).Current("case_id") Is DBNull.Value Then
                 nCaseId = CType(Me.BindingContext(myDataset, ZTableName).Current("case_id"), Integer)
             End If
         Else
@@ -2608,7 +2608,7 @@ Public Class swfrmBase
 
                             ' DefaultView.Item(0) needs at least one row, so this is used only
                             ' after loading.
-                            If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swRadioButton).ZColumnName) Is System.Convert.DBNull.Value Then
+                            If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swRadioButton).ZColumnName) Is DBNull.Value Then
 
                                 If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swRadioButton).ZColumnName).ToString = "" Then
 
@@ -2638,7 +2638,7 @@ Public Class swfrmBase
 
                     If myDataset.Tables(ZTableName).Columns.Contains(CType(ctrl, swCheckBox).ZColumnName) Then
 
-                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swCheckBox).ZColumnName) Is System.Convert.DBNull.Value Then
+                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swCheckBox).ZColumnName) Is DBNull.Value Then
                             If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swCheckBox).ZColumnName).ToString = "" Then
 
                                 Return True
@@ -2673,7 +2673,7 @@ Public Class swfrmBase
 
                         If myDataset.Tables(ZTableName).Columns.Contains(CType(ctrl, swTextBox).ZColumnName) Then
 
-                            If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swTextBox).ZColumnName) Is System.Convert.DBNull.Value Then
+                            If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swTextBox).ZColumnName) Is DBNull.Value Then
                                 If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swTextBox).ZColumnName).ToString = "" Then
 
                                     Return True
@@ -2699,7 +2699,7 @@ Public Class swfrmBase
 
                     If myDataset.Tables(ZTableName).Columns.Contains(CType(ctrl, swDateTimePicker).ZColumnName) Then
 
-                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swDateTimePicker).ZColumnName) Is System.Convert.DBNull.Value Then
+                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swDateTimePicker).ZColumnName) Is DBNull.Value Then
                             If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swDateTimePicker).ZColumnName).ToString = "" Then
 
                                 Return True
@@ -2722,7 +2722,7 @@ Public Class swfrmBase
 
                     If myDataset.Tables(ZTableName).Columns.Contains(CType(ctrl, swComboBox).ZColumnName) Then
 
-                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swComboBox).ZColumnName) Is System.Convert.DBNull.Value Then
+                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swComboBox).ZColumnName) Is DBNull.Value Then
                             If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swComboBox).ZColumnName).ToString = "" Then
 
                                 Return True
@@ -2745,7 +2745,7 @@ Public Class swfrmBase
 
                     If myDataset.Tables(ZTableName).Columns.Contains(CType(ctrl, swRichTextBox).ZColumnName) Then
 
-                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swRichTextBox).ZColumnName) Is System.Convert.DBNull.Value Then
+                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swRichTextBox).ZColumnName) Is DBNull.Value Then
                             If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swRichTextBox).ZColumnName).ToString = "" Then
 
 
@@ -2772,7 +2772,7 @@ Public Class swfrmBase
                     If myDataset.Tables(ZTableName).Columns.Contains(CType(ctrl, swInkEdit).ZColumnName) Then
 
 
-                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swInkEdit).ZColumnName) Is System.Convert.DBNull.Value Then
+                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swInkEdit).ZColumnName) Is DBNull.Value Then
                             If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swInkEdit).ZColumnName).ToString = "" Then
 
                                 Return True
@@ -2796,7 +2796,7 @@ Public Class swfrmBase
                     If myDataset.Tables(ZTableName).Columns.Contains(CType(ctrl, swInkEditNumbers).ZColumnName) Then
 
 
-                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swInkEditNumbers).ZColumnName) Is System.Convert.DBNull.Value Then
+                        If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swInkEditNumbers).ZColumnName) Is DBNull.Value Then
                             If Not myDataset.Tables(ZTableName).DefaultView.Item(0).Item(CType(ctrl, swInkEditNumbers).ZColumnName).ToString = "" Then
 
                                 Return True
