@@ -1728,8 +1728,6 @@ Public Class swfrmBase
 
     Private cmdInsert As SqlCommand
     Private cmdUpdate As SqlCommand
-    Dim parmInsert As SqlParameter
-    Dim parmUpdate As SqlParameter
     Public sTableName As String
     Public AlternateTableName As String
 
@@ -1882,12 +1880,10 @@ Public Class swfrmBase
             End If
             If TypeOf ctrl Is swInkPicture Then
                 Dim byImage As Byte()
-                Dim swInkPicture As swInkPicture
                 ' A fresh Ink is reloaded from row 0. Unlike CreateBinds, the overlay Ink is
                 ' replaced whatever the treatment-screen flags are.
                 Dim inkForm As New Ink
 
-                swInkPicture = CType(ctrl, swInkPicture)
                 If Not CType(ctrl, swInkPicture).ZColumnName = "" Then
                     If Not bNew Then
                         If Not myDataset.Tables(sTableName).Rows(0).Item(CType(ctrl, swInkPicture).ZColumnName) Is Nothing _
@@ -2234,8 +2230,6 @@ Public Class swfrmBase
 
     Public Function LogVisitChanges(ByRef VisitId As Integer, ByRef TableName As String, ByRef ColumnName As String, ByRef NewValue As String, ByRef OldValue As String) As Boolean
         Dim sSQL As String
-
-        Dim dtNow As DateTime = Now
 
         ' A change between two blank values is not logged.
         If NewValue.Trim = "" And OldValue.Trim = "" Then
