@@ -993,7 +993,7 @@ Public Class swfrmBase
         Dim ctrl As Control
         Dim bind As Binding
         Dim byImage As Byte()
-        Dim n_valueColumn As Long
+        Dim nBigIntValueColumn As Long
 
         For Each ctrl In ctl.Controls
             'Do not add controls from the TabPage called SkipMe to the SQL statement
@@ -1138,7 +1138,7 @@ Public Class swfrmBase
 
                     ElseIf CType(ctrl, swTextBox).ZDataType = "BigInt" Then
                         If Not CType(ctrl, swTextBox).Text = "" Then
-                            n_valueColumn = Convert.ToInt64(CType(ctrl, swTextBox).Text)
+                            nBigIntValueColumn = Convert.ToInt64(CType(ctrl, swTextBox).Text)
                         End If
 
                         LoadAdapterBinds(myDataAdapter, CType(ctrl, swTextBox).ZColumnName, SqlDbType.Int)
@@ -1539,21 +1539,21 @@ Public Class swfrmBase
             End If
 
             If TypeOf ctrl Is swRadioButton Then
-                Dim swRadioButton As swRadioButton = ctrl
+                Dim rb As swRadioButton = ctrl
 
                 ' Only controls with a ZControlId above 0 are translated.
-                If swRadioButton.ZControlId > 0 Then
-                    swRadioButton.LanguageTranslation(languageId)
+                If rb.ZControlId > 0 Then
+                    rb.LanguageTranslation(languageId)
                 End If
 
 
             End If
 
             If TypeOf ctrl Is swCheckBox Then
-                Dim swCheckBox As swCheckBox = ctrl
+                Dim chk As swCheckBox = ctrl
 
-                If swCheckBox.ZControlId > 0 Then
-                    swCheckBox.LanguageTranslation(languageId)
+                If chk.ZControlId > 0 Then
+                    chk.LanguageTranslation(languageId)
                 End If
 
 
@@ -1561,18 +1561,18 @@ Public Class swfrmBase
 
 
             If TypeOf ctrl Is swLabel Then
-                Dim swLabel As swLabel = ctrl
-                If swLabel.ZControlId > 0 Then
-                    swLabel.LanguageTranslation(languageId)
+                Dim lbl As swLabel = ctrl
+                If lbl.ZControlId > 0 Then
+                    lbl.LanguageTranslation(languageId)
                 End If
 
             End If
 
 
             If TypeOf ctrl Is swButton Then
-                Dim swButton As swButton = ctrl
-                If swButton.ZControlId > 0 Then
-                    swButton.LanguageTranslation(languageId)
+                Dim btn As swButton = ctrl
+                If btn.ZControlId > 0 Then
+                    btn.LanguageTranslation(languageId)
                 End If
 
             End If
@@ -1614,52 +1614,52 @@ Public Class swfrmBase
             End If
 
             If TypeOf ctrl Is swRadioButton Then
-                Dim swRadioButton As swRadioButton = ctrl
-                If Not swRadioButton.ZColumnName = "" Then
+                Dim rb As swRadioButton = ctrl
+                If Not rb.ZColumnName = "" Then
                     ' A disabled radio button forces its column to null whatever was loaded.
-                    If swRadioButton.Enabled = False Then
-                        swRadioButton.Checked = False
-                        swRadioButton.ZDatabaseValue = Nothing
-                        CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(swRadioButton.ZColumnName) = Convert.DBNull
-                    ElseIf swRadioButton.Checked = False Then
+                    If rb.Enabled = False Then
+                        rb.Checked = False
+                        rb.ZDatabaseValue = Nothing
+                        CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(rb.ZColumnName) = Convert.DBNull
+                    ElseIf rb.Checked = False Then
 
                         ' On a new record an unchecked radio button is unbound, so it cannot write
                         ' its value into the row.
                         If bNew Then
-                            swRadioButton.DataBindings.Clear()
+                            rb.DataBindings.Clear()
                         End If
                     End If
                 End If
             End If
 
             If TypeOf ctrl Is swComboBox Then
-                Dim swComboBox As swComboBox = ctrl
+                Dim cbo As swComboBox = ctrl
 
-                If Not swComboBox.ZColumnName = "" Then
+                If Not cbo.ZColumnName = "" Then
                     ' An empty selection or "-1" is stored as null.
-                    If CType(swComboBox.SelectedValue, String) = "" Or CType(swComboBox.SelectedValue, String) = "-1" Then
-                        CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(swComboBox.ZColumnName) = Convert.DBNull
+                    If CType(cbo.SelectedValue, String) = "" Or CType(cbo.SelectedValue, String) = "-1" Then
+                        CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(cbo.ZColumnName) = Convert.DBNull
 
                     End If
                 End If
 
             End If
             If TypeOf ctrl Is swTextBox Then
-                Dim swTextBox As swTextBox = ctrl
+                Dim txt As swTextBox = ctrl
 
-                If swTextBox.bNotesMiscKey And (Not swTextBox.Text = "") Then
-                    nNotesMiscKey = CType(swTextBox.Text, Integer)
+                If txt.bNotesMiscKey And (Not txt.Text = "") Then
+                    nNotesMiscKey = CType(txt.Text, Integer)
                     gNotesMiscKey = nNotesMiscKey
                 End If
 
 
-                If Not swTextBox.Z_Val_MaskEdit Is Nothing Then
-                    If Not swTextBox.Z_Val_MaskEdit = "" Then
+                If Not txt.Z_Val_MaskEdit Is Nothing Then
+                    If Not txt.Z_Val_MaskEdit = "" Then
                         ' Text still equal to the mask template means nothing was typed, so the
                         ' column is set to null.
-                        If swTextBox.Text = swTextBox.Z_Val_MaskEdit Then
-                            swTextBox.Text = Nothing
-                            CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(swTextBox.ZColumnName) = Convert.DBNull
+                        If txt.Text = txt.Z_Val_MaskEdit Then
+                            txt.Text = Nothing
+                            CType(BindingContext(myDataset, sTableName), CurrencyManager).Current(txt.ZColumnName) = Convert.DBNull
                         End If
                     End If
                 End If
@@ -1982,13 +1982,13 @@ Public Class swfrmBase
     End Sub
     Public Sub PassOverTabPages()
         Dim ctrl As Control
-        Dim TabIndex As Integer = 0
+        Dim nPageIndex As Integer = 0
 
 
         For Each ctrl In Me.Controls
             If TypeOf ctrl Is TabControl Then
                 With CType(ctrl, TabControl)
-                    TabIndex = 0
+                    nPageIndex = 0
 
 
                     .SuspendLayout()
@@ -1996,9 +1996,9 @@ Public Class swfrmBase
                     ' Every tab page is selected once and the first page is then reselected, so
                     ' each page has been shown before use. Only TabControls placed directly on the
                     ' form are covered.
-                    While TabIndex < .TabCount
-                        .SelectedIndex = TabIndex
-                        TabIndex += 1
+                    While nPageIndex < .TabCount
+                        .SelectedIndex = nPageIndex
+                        nPageIndex += 1
 
 
                     End While
@@ -2118,7 +2118,7 @@ Public Class swfrmBase
         Dim oCurr As Object
         Dim sOrigDescription As String = ""
         Dim sCurrDescription As String = ""
-        Dim o As DataColumn
+        Dim col As DataColumn
         Dim dtOrig As DateTime
         Dim dtCurr As DateTime
         Dim row As DataRow
@@ -2161,13 +2161,13 @@ Public Class swfrmBase
             'log each change we made.
             row = myDataset.Tables(ZTableName).Rows(0)
 
-            For Each o In row.Table.Columns
+            For Each col In row.Table.Columns
                 ' Dates are compared as short date strings, so a change that only moves the time
                 ' of day is not logged.
-                If o.DataType Is GetType(DateTime) Then
+                If col.DataType Is GetType(DateTime) Then
                     Try
-                        If Not row.Item(o.ColumnName, DataRowVersion.Original) Is System.DBNull.Value Then
-                            dtOrig = CType(row.Item(o.ColumnName, DataRowVersion.Original), DateTime)
+                        If Not row.Item(col.ColumnName, DataRowVersion.Original) Is System.DBNull.Value Then
+                            dtOrig = CType(row.Item(col.ColumnName, DataRowVersion.Original), DateTime)
                             oOrig = dtOrig.ToShortDateString
                         Else
                             oOrig = ""
@@ -2175,8 +2175,8 @@ Public Class swfrmBase
                     Catch ex As Exception
                         oOrig = ""
                     End Try
-                    If Not row.Item(o.ColumnName, DataRowVersion.Current) Is System.DBNull.Value Then
-                        dtCurr = CType(row.Item(o.ColumnName, DataRowVersion.Current), DateTime)
+                    If Not row.Item(col.ColumnName, DataRowVersion.Current) Is System.DBNull.Value Then
+                        dtCurr = CType(row.Item(col.ColumnName, DataRowVersion.Current), DateTime)
                         oCurr = dtCurr.ToShortDateString
                     Else
                         oCurr = ""
@@ -2185,39 +2185,39 @@ Public Class swfrmBase
                     Try
                         ' A row that has no Original version throws here, and the old value is
                         ' then taken as "".
-                        oOrig = row.Item(o.ColumnName, DataRowVersion.Original)
+                        oOrig = row.Item(col.ColumnName, DataRowVersion.Original)
                     Catch ex As Exception
                         oOrig = ""
 
                     End Try
-                    oCurr = row.Item(o.ColumnName, DataRowVersion.Current)
+                    oCurr = row.Item(col.ColumnName, DataRowVersion.Current)
                 End If
 
                 Try
 
                     ' Bookkeeping and id columns are never audited, even when they changed.
                     If (Not Object.Equals(oOrig, oCurr)) And _
-                    (Not o.ColumnName.ToLower = "row_version") And _
-                    (Not o.ColumnName.ToLower = "update_dt") And _
-                    (Not o.ColumnName.ToLower = "update_employee_id") And _
-                    (Not o.ColumnName.ToLower = "create_dt") And _
-                    (Not o.ColumnName.ToLower = "create_employee_id") And _
-                    (Not o.ColumnName.ToLower = "patient_id") And _
-                    (Not o.ColumnName.ToLower = "case_id") And _
-                    (Not o.ColumnName.ToLower = "visit_id") Then
+                    (Not col.ColumnName.ToLower = "row_version") And _
+                    (Not col.ColumnName.ToLower = "update_dt") And _
+                    (Not col.ColumnName.ToLower = "update_employee_id") And _
+                    (Not col.ColumnName.ToLower = "create_dt") And _
+                    (Not col.ColumnName.ToLower = "create_employee_id") And _
+                    (Not col.ColumnName.ToLower = "patient_id") And _
+                    (Not col.ColumnName.ToLower = "case_id") And _
+                    (Not col.ColumnName.ToLower = "visit_id") Then
                         ' Combo columns are logged with their displayed text rather than the
                         ' stored value.
-                        If IsComboBoxColumn(o.ColumnName, sOrigDescription, sCurrDescription) Then
-                            AuditInsert(ZScreenId, nPatientId, nCaseId, nVisitId, sOrigDescription, sCurrDescription, ZTableName, o.ColumnName, "M")
+                        If IsComboBoxColumn(col.ColumnName, sOrigDescription, sCurrDescription) Then
+                            AuditInsert(ZScreenId, nPatientId, nCaseId, nVisitId, sOrigDescription, sCurrDescription, ZTableName, col.ColumnName, "M")
                             If bLogVisitChanges Then
-                                LogVisitChanges(nVisitId, ZTableName, o.ColumnName, sCurrDescription, sOrigDescription)
+                                LogVisitChanges(nVisitId, ZTableName, col.ColumnName, sCurrDescription, sOrigDescription)
                             End If
                         Else
 
-                            AuditInsert(ZScreenId, nPatientId, nCaseId, nVisitId, oOrig.ToString, oCurr.ToString, ZTableName, o.ColumnName, "M")
+                            AuditInsert(ZScreenId, nPatientId, nCaseId, nVisitId, oOrig.ToString, oCurr.ToString, ZTableName, col.ColumnName, "M")
 
                             If bLogVisitChanges Then
-                                LogVisitChanges(nVisitId, ZTableName, o.ColumnName, oCurr.ToString, oOrig.ToString)
+                                LogVisitChanges(nVisitId, ZTableName, col.ColumnName, oCurr.ToString, oOrig.ToString)
                             End If
                         End If
                     End If
@@ -2329,11 +2329,11 @@ Public Class swfrmBase
 
             If TypeOf ctrl Is TabPage Then
                 If CType(ctrl, TabPage).Name <> "tpNewCondition2" Then
-                    Dim swTabControl As TabControl = ctrl.Parent
+                    Dim tcParent As TabControl = ctrl.Parent
                     ' Visible is False for any control whose parent is hidden, so each tab page is
                     ' selected first to let its controls pass the Visible test below.
                     ' tpNewCondition2 is neither selected nor cleared.
-                    swTabControl.SelectedTab = ctrl
+                    tcParent.SelectedTab = ctrl
                     ClearAllData(ctrl)
                 End If
             ElseIf TypeOf ctrl Is Panel Then
@@ -2542,7 +2542,7 @@ Public Class swfrmBase
 
     End Sub
 
-    Private Sub SelectDynamicCombo(ByVal DynamicId As Integer, ByVal swLearningComboBox As swLearningComboBox)
+    Private Sub SelectDynamicCombo(ByVal DynamicId As Integer, ByVal cbo As swLearningComboBox)
         Dim nVisitId As Integer
         Dim sSQL As String
         Dim dr As SqlDataReader
@@ -2555,8 +2555,8 @@ Public Class swfrmBase
 
         dr = dbHelper.ExecuteReader(gDBConnection1, CommandType.Text, sSQL)
         If dr.Read() Then
-            swLearningComboBox.Text = sNullToEmpty(dr.Item("description"))
-            swLearningComboBox.OriginalValue = swLearningComboBox.Text
+            cbo.Text = sNullToEmpty(dr.Item("description"))
+            cbo.OriginalValue = cbo.Text
         End If
         dr.Close()
 
