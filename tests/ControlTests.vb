@@ -1,5 +1,6 @@
 ''' <summary>
-''' The window controls in load, save, reset and erase (jobs 9 to 14), through the demo screen.
+''' The window controls in load, save, reset, erase, translation, activation and help, through
+''' the demo screen.
 ''' </summary>
 <TestFixture>
 Public Class ControlTests

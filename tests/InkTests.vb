@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 8: ink pictures saved into their image column and loaded back, on a Tablet PC and off it.
+''' Ink pictures saved into their image column and loaded back, on a Tablet PC and off it.
 ''' </summary>
 <TestFixture>
 Public Class InkTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 1, 2 and 16: a screen opened on an existing row and for a new row.
+''' A screen opened on an existing row and for a new row.
 ''' </summary>
 <TestFixture>
 Public Class LoadTests

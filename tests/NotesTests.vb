@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 6 and 7: the screen's notes behind the details button, and learning combos.
+''' The screen's notes behind the details button, and learning combos.
 ''' </summary>
 <TestFixture>
 Public Class NotesTests

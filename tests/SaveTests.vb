@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 3, 4 and 5: saving a new row, a changed row, and the saves that are refused or skipped.
+''' Saving a new row, a changed row, and the saves that are refused or skipped.
 ''' </summary>
 <TestFixture>
 Public Class SaveTests
