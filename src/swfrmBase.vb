@@ -1503,7 +1503,7 @@ Public Class swfrmBase
                     rb = CType(ctrl, swRadioButton)
                     If rb.ZFamily = iFamily Then
                         If rb.ZSaveValue = RadioButtonValues(iFamily) Then
-                            CType(ctrl, RadioButton).Checked = True
+                            rb.Checked = True
                             Exit For
                         End If
                     End If
